@@ -26,6 +26,28 @@ Public Module Hilfen
 		Return CType(WarteAufFenster(Function(objFenster) TypeOf objFenster Is frmInstallation), frmInstallation)
 	End Function
 
+	Public Function ZeigeDialog(ByVal objStart As Start) As frmInstallation
+		Return Starte(Sub() Call New frmInstallation(objStart).ShowDialog())
+	End Function
+
+	''' <summary>
+	''' Enters the target folder and clicks "Installieren".
+	''' </summary>
+	Public Sub Installiere(ByVal objFormular As frmInstallation, ByVal strZiel As String)
+		objFormular.Invoke(Sub()
+							   Feld(objFormular).Text = strZiel
+							   Knopf(objFormular).PerformClick()
+						   End Sub)
+	End Sub
+
+	Public Function Feld(ByVal objFormular As frmInstallation) As System.Windows.Forms.TextBox
+		Return objFormular.Controls.OfType(Of System.Windows.Forms.TextBox).First
+	End Function
+
+	Public Function Knopf(ByVal objFormular As frmInstallation) As System.Windows.Forms.Button
+		Return objFormular.Controls.OfType(Of System.Windows.Forms.Button).First
+	End Function
+
 	Public Function WarteAufFenster(ByVal Bedingung As Func(Of System.Windows.Forms.Form, Boolean)) As System.Windows.Forms.Form
 		Dim datEnde As Date = Now.AddSeconds(30)
 		Dim strOffen As String = ""

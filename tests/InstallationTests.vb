@@ -1,0 +1,92 @@
+Public Class InstallationTests
+	Private Const strAbgeschlossen As String = "Installation abgeschlossen"
+	Private Const strLaufendesProgramm As String = "Aktive WinStripe-Instanz gefunden..."
+
+	<Xunit.Fact()> _
+	Public Sub Installation_EntpacktJedeDateiEntschlüsseltInsZielverzeichnis()
+		Dim strZiel As String = NeuesPaket() + "/ziel"
+		Dim objFormular As frmInstallation = ZeigeDialog(New Start)
+		Xunit.Assert.Equal("WinStripe-Installation 1.2.65", objFormular.Text)
+		Xunit.Assert.Equal(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ProgramFiles) + "\VALVAVAN\WinStripe", Feld(objFormular).Text)
+		Installiere(objFormular, strZiel)
+		Antworte(strAbgeschlossen)
+		Xunit.Assert.True(WarteBisGeschlossen(objFormular))
+		Xunit.Assert.Equal("Platzhalter: steht hier fuer das installierte Programm." + vbLf, System.IO.File.ReadAllText(strZiel + "\winstripe.exe"))
+		Xunit.Assert.Equal("Platzhalter: eine Datei im Unterordner Daten." + vbLf, System.IO.File.ReadAllText(strZiel + "\Daten\liesmich.txt"))
+		Dim prbFortschritt As System.Windows.Forms.ProgressBar = objFormular.Controls.OfType(Of System.Windows.Forms.ProgressBar).First
+		Xunit.Assert.Equal({2, 2}, {prbFortschritt.Value, prbFortschritt.Maximum})
+	End Sub
+
+	<Xunit.Fact()> _
+	Public Sub FehlerhaftesPaket_EndetMitMeldungOhneZuEntpacken()
+		Dim Fälle() As Tuple(Of Action(Of String), String, String) = { _
+			Tuple.Create(Of Action(Of String), String, String)(Sub(strOrdner) System.IO.File.Delete(strOrdner + "/1.dat"), "Installationspaket unvollständig!", "unvollständig"), _
+			Tuple.Create(Of Action(Of String), String, String)(Sub(strOrdner) System.IO.File.Delete(strOrdner + "/SHELLLNK.TLB"), "Installationspaket unvollständig!", "unvollständig"), _
+			Tuple.Create(Of Action(Of String), String, String)(Sub(strOrdner)
+																   Dim abytDaten() As Byte = System.IO.File.ReadAllBytes(strOrdner + "/2.dat")
+																   abytDaten(5) = abytDaten(5) Xor CByte(1)
+																   System.IO.File.WriteAllBytes(strOrdner + "/2.dat", abytDaten)
+															   End Sub, "Installationsprogramm beschädigt!", "Das Installationspaket ist beschädigt")}
+		For Each Fall As Tuple(Of Action(Of String), String, String) In Fälle
+			Dim strOrdner As String = NeuesPaket()
+			Fall.Item1.Invoke(strOrdner)
+			Dim objFormular As frmInstallation = ZeigeDialog(New Start)
+			Installiere(objFormular, strOrdner + "/ziel")
+			Xunit.Assert.Contains(Fall.Item3, Antworte(Fall.Item2))
+			Xunit.Assert.True(WarteBisGeschlossen(objFormular))
+			Xunit.Assert.Empty(System.IO.Directory.GetFileSystemEntries(strOrdner, "ziel*"))
+		Next
+	End Sub
+
+	<Xunit.Fact()> _
+	Public Sub LaufendesProgramm_AbbrechenEndetIgnorierenInstalliert()
+		Dim strOrdner As String = NeuesPaket()
+		System.IO.File.Copy("/bin/sleep", strOrdner + "/winstripe")
+		Dim objProgramm As System.Diagnostics.Process = System.Diagnostics.Process.Start(strOrdner + "/winstripe", "60")
+		Try
+			Dim objFormular As frmInstallation = ZeigeDialog(New Start)
+			Installiere(objFormular, strOrdner + "/ziel")
+			Antworte(strLaufendesProgramm, System.Windows.Forms.DialogResult.Abort)
+			Antworte("Installation abbrechen", System.Windows.Forms.DialogResult.Yes)
+			Xunit.Assert.True(WarteBisGeschlossen(objFormular))
+			Xunit.Assert.Empty(System.IO.Directory.GetFileSystemEntries(strOrdner, "ziel*"))
+
+			objFormular = ZeigeDialog(New Start)
+			Installiere(objFormular, strOrdner + "/ziel")
+			Antworte(strLaufendesProgramm, System.Windows.Forms.DialogResult.Ignore)
+			Antworte(strAbgeschlossen)
+			Xunit.Assert.True(System.IO.File.Exists(strOrdner + "/ziel\winstripe.exe"))
+		Finally
+			objProgramm.Kill()
+		End Try
+	End Sub
+
+	<Xunit.Fact()> _
+	Public Sub NichtEntschlüsselbareDatei_WarntUndInstalliertDenRest()
+		Dim strZiel As String = NeuesPaket() + "/ziel"
+		Dim objStart As New Start
+		Dim objDatei As Datei = objStart.Dateien(1)
+		objStart.Dateien(1) = New Datei(objDatei.CodeName, objDatei.Name, objDatei.Hash, New Byte(31) {}, objDatei.IV)
+		Installiere(ZeigeDialog(objStart), strZiel)
+		Xunit.Assert.EndsWith(vbCrLf + "CP 2", Antworte("Fehler während der Installation"))
+		Antworte(strAbgeschlossen)
+		Xunit.Assert.True(System.IO.File.Exists(strZiel + "\winstripe.exe"))
+	End Sub
+
+	<Xunit.Fact()> _
+	Public Sub ZielverzeichnisNichtErstellbar_GibtFeldUndKnopfWiederFrei()
+		Dim strOrdner As String = NeuesPaket()
+		' ErstelleZielverzeichnis creates "<Ordner>/datei\\ziel", where a file stands in the way.
+		System.IO.File.WriteAllText(strOrdner + "/datei\\ziel", "")
+		Dim objFormular As frmInstallation = ZeigeDialog(New Start)
+		Installiere(objFormular, strOrdner + "/datei\ziel")
+		Antworte("Zielverzeichnis ungültig!")
+		Dim datEnde As Date = Now.AddSeconds(30)
+		While (Feld(objFormular).Enabled And Knopf(objFormular).Enabled) = False And Now < datEnde
+			System.Threading.Thread.Sleep(50)
+		End While
+		Xunit.Assert.True(Feld(objFormular).Enabled And Knopf(objFormular).Enabled)
+		Xunit.Assert.False(System.IO.File.Exists(strOrdner + "/datei\ziel\winstripe.exe"))
+		objFormular.Invoke(Sub() objFormular.Close())
+	End Sub
+End Class
