@@ -48,8 +48,52 @@ Public Class frmInstallation
 			Return
 		End If
 		Funktionen.DateienKopieren(strZielverzeichnis, Me.objStart, Me, objFortschritt)
+		ErstelleBenutzerordner(strZielverzeichnis)
+		ErstelleVerknüpfungen(strZielverzeichnis)
 		System.Windows.Forms.MessageBox.Show("Die Installation von WinStripe ist abgeschlossen.", "Installation abgeschlossen", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information, System.Windows.Forms.MessageBoxDefaultButton.Button1)
 		Me.Invoke(New System.Windows.Forms.MethodInvoker(AddressOf Me.Close))
+	End Sub
+
+	''' <summary>
+	''' Grants the built-in Users group, by its SID as group names differ by language, Modify
+	''' rights on each user folder, inherited by its subfolders and files.
+	''' </summary>
+	Private Sub ErstelleBenutzerordner(ByVal Zielverzeichnis As String)
+		For Each strOrdner As String In AutoGen.NTFSRechte()
+			Try
+				System.IO.Directory.CreateDirectory(Zielverzeichnis + "\" + strOrdner)
+				Dim objRechte As System.Security.AccessControl.DirectorySecurity = System.IO.Directory.GetAccessControl(Zielverzeichnis + "\" + strOrdner)
+				objRechte.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(New System.Security.Principal.SecurityIdentifier(System.Security.Principal.WellKnownSidType.BuiltinUsersSid, Nothing), System.Security.AccessControl.FileSystemRights.Modify, System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit, System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow))
+				System.IO.Directory.SetAccessControl(Zielverzeichnis + "\" + strOrdner, objRechte)
+			Catch ex As Exception
+				Funktionen.Fehlermeldung("NTFS " + strOrdner)
+			End Try
+		Next
+	End Sub
+
+	Private Sub ErstelleVerknüpfungen(ByVal Zielverzeichnis As String)
+		For Each objVerknüpfung As Verknüpfung In Me.objStart.Verknüpfung
+			Try
+				Dim strOrdner As String
+				Select Case objVerknüpfung.Ort
+					Case Ort.Desktop
+						strOrdner = System.Environment.GetFolderPath(System.Environment.SpecialFolder.DesktopDirectory)
+					Case Ort.Startmenü_Einzel
+						strOrdner = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Programs)
+					Case Else
+						strOrdner = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Programs) + "\" + objVerknüpfung.Name
+						System.IO.Directory.CreateDirectory(strOrdner)
+				End Select
+				Dim objShell As Object = CreateObject("WScript.Shell")
+				Dim objLnk As Object = objShell.CreateShortcut(strOrdner + "\" + objVerknüpfung.Name + ".lnk")
+				objLnk.TargetPath = Zielverzeichnis + "\" + objVerknüpfung.Dateiname
+				objLnk.WorkingDirectory = Zielverzeichnis
+				objLnk.Description = objVerknüpfung.Kommentar
+				objLnk.Save()
+			Catch ex As Exception
+				Funktionen.Fehlermeldung("LNK " + objVerknüpfung.Name)
+			End Try
+		Next
 	End Sub
 
 	Private Sub Sperre(ByVal Gesperrt As Boolean)

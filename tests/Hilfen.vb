@@ -50,19 +50,16 @@ Public Module Hilfen
 
 	Public Function WarteAufFenster(ByVal Bedingung As Func(Of System.Windows.Forms.Form, Boolean)) As System.Windows.Forms.Form
 		Dim datEnde As Date = Now.AddSeconds(30)
-		Dim strOffen As String = ""
 		While Now < datEnde
 			Try
-				strOffen = ""
 				For Each objFenster As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToArray
-					strOffen += " [" + objFenster.Text + ": " + Meldungstext(objFenster) + "]"
 					If objFenster.Visible AndAlso Bedingung(objFenster) Then Return objFenster
 				Next
 			Catch ex As InvalidOperationException
 			End Try
 			System.Threading.Thread.Sleep(50)
 		End While
-		Throw New TimeoutException("Offen:" + strOffen)
+		Throw New TimeoutException()
 	End Function
 
 	Public Function WarteBisGeschlossen(ByVal objFenster As System.Windows.Forms.Form) As Boolean
@@ -83,6 +80,20 @@ Public Module Hilfen
 		objBox.Invoke(Sub() objBox.DialogResult = Antwort)
 		WarteBisGeschlossen(objBox)
 		Return strText
+	End Function
+
+	''' <summary>
+	''' Answers the run's warnings up to its completion message and returns their texts.
+	''' </summary>
+	Public Function SchließeAb() As List(Of String)
+		Dim lstWarnungen As New List(Of String)
+		While True
+			Dim strTitel As String = WarteAufFenster(Function(objFenster) objFenster.GetType.Name = "MessageBoxForm" AndAlso (objFenster.Text = "Fehler während der Installation" Or objFenster.Text = "Installation abgeschlossen")).Text
+			Dim strText As String = Antworte(strTitel)
+			If strTitel = "Installation abgeschlossen" Then Return lstWarnungen
+			lstWarnungen.Add(strText)
+		End While
+		Return lstWarnungen
 	End Function
 
 	Private Function Meldungstext(ByVal objFenster As System.Windows.Forms.Form) As String
