@@ -16,14 +16,15 @@ Public Module Hilfen
 	End Function
 
 	''' <summary>
-	''' Runs Aufruf on an STA thread, as a Windows Forms program's main thread, and returns the
-	''' dialog once it shows.
+	''' Runs Aufruf on an STA thread, as a Windows Forms program's main thread, and returns the new
+	''' dialog once its button can be clicked (PerformClick does nothing before that).
 	''' </summary>
 	Public Function Starte(ByVal Aufruf As System.Threading.ThreadStart) As frmInstallation
+		Dim objAlte() As System.Windows.Forms.Form = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToArray
 		Dim thrDialog As New System.Threading.Thread(Aufruf)
 		thrDialog.SetApartmentState(System.Threading.ApartmentState.STA)
 		thrDialog.Start()
-		Return CType(WarteAufFenster(Function(objFenster) TypeOf objFenster Is frmInstallation), frmInstallation)
+		Return CType(WarteAufFenster(Function(objFenster) TypeOf objFenster Is frmInstallation AndAlso objAlte.Contains(objFenster) = False AndAlso Knopf(CType(objFenster, frmInstallation)).CanSelect), frmInstallation)
 	End Function
 
 	Public Function ZeigeDialog(ByVal objStart As Start) As frmInstallation
