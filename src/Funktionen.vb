@@ -88,7 +88,7 @@ Public Class Funktionen
 		Dim zerlageZielverzeichnis() As String = Split(Verzeichnis, "\")
 		Dim strAktuellerPfad As String = zerlageZielverzeichnis(0) + "\"
 		For i As Integer = 1 To zerlageZielverzeichnis.Length - 1
-			If System.IO.Directory.Exists(zerlageZielverzeichnis(i)) = False Then
+			If System.IO.Directory.Exists(strAktuellerPfad + "\" + zerlageZielverzeichnis(i)) = False Then
 				Try
 					System.IO.Directory.CreateDirectory(strAktuellerPfad + "\" + zerlageZielverzeichnis(i))
 				Catch ex As Exception
@@ -108,8 +108,10 @@ Public Class Funktionen
 		Formular.Invoke(SetzeFortschritt, 0, 0, Start.Dateien.Count)
 		Dim intAktuelleDatei As Integer = 0
 		For Each Dateiinformation As Datei In Start.Dateien.ToArray
+			Dim ausgangsDatei As System.IO.FileStream = Nothing
+			Dim zieldatei As System.IO.FileStream = Nothing
 			Try
-				Dim ausgangsDatei As New System.IO.FileStream(Start.Ort + Dateiinformation.CodeName, System.IO.FileMode.Open)
+				ausgangsDatei = New System.IO.FileStream(Start.Ort + Dateiinformation.CodeName, System.IO.FileMode.Open)
 				Dim Entschlüsselung As New System.Security.Cryptography.RijndaelManaged
 				Entschlüsselung.Key = Dateiinformation.Schlüssel
 				Entschlüsselung.IV = Dateiinformation.IV
@@ -123,7 +125,7 @@ Public Class Funktionen
 				' that may be read-only.
 				If System.IO.File.Exists(Zielverzeichnis + "\" + Dateiinformation.Name) = True Then _
  System.IO.File.SetAttributes(Zielverzeichnis + "\" + Dateiinformation.Name, System.IO.FileAttributes.Normal)
-				Dim zieldatei As New System.IO.FileStream(Zielverzeichnis + "\" + Dateiinformation.Name, System.IO.FileMode.Create)
+				zieldatei = New System.IO.FileStream(Zielverzeichnis + "\" + Dateiinformation.Name, System.IO.FileMode.Create)
 				' Declaring (50) gives 51 elements, but only 50 are used per read.
 				Dim ByteDaten(50) As Byte
 				Dim EndeNichtErreicht As Boolean = False
@@ -142,6 +144,8 @@ Public Class Funktionen
 				intAktuelleDatei += 1
 				Formular.Invoke(SetzeFortschritt, 0, intAktuelleDatei, Start.Dateien.Count)
 			Catch ex As Exception
+				If ausgangsDatei IsNot Nothing Then ausgangsDatei.Close()
+				If zieldatei IsNot Nothing Then zieldatei.Close()
 				' The error code is "CP " plus the code name with ".dat" removed, e.g. "x.dat"
 				' gives "CP x".
 				Fehlermeldung("CP " + Dateiinformation.CodeName.Replace(".dat", ""))

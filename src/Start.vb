@@ -13,7 +13,7 @@ Public Class Start
 		' This runs after the dialog closes whatever its outcome, silently removing the product
 		' registered under the product code passed to msiexec /x.
 		Dim psiUninstall As New System.Diagnostics.ProcessStartInfo
-		psiUninstall.UseShellExecute = False
+		psiUninstall.UseShellExecute = True
 		psiUninstall.FileName = System.Environment.GetFolderPath(System.Environment.SpecialFolder.System) + "\msiexec.exe"
 		psiUninstall.Arguments = "/quiet /x {091CA659-8A02-4C2E-8476-22D1A4E172D3}"
 		psiUninstall.CreateNoWindow = True

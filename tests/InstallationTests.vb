@@ -106,4 +106,13 @@ Public Class InstallationTests
 		Xunit.Assert.False(System.IO.File.Exists(strOrdner + "/datei\ziel\winstripe.exe"))
 		objFormular.Invoke(Sub() objFormular.Close())
 	End Sub
+
+	<Xunit.Fact()> _
+	Public Sub Zielverzeichnis_WirdAuchNebenGleichnamigemOrdnerImArbeitsordnerAngelegt()
+		Dim strOrdner As String = NeuesPaket()
+		System.IO.Directory.CreateDirectory(strOrdner + "/WinStripe")
+		' Under Mono the preset target "\VALVAVAN\WinStripe" makes "\\VALVAVAN", then "\\VALVAVAN\WinStripe".
+		Xunit.Assert.True(Funktionen.ErstelleZielverzeichnis("\VALVAVAN\WinStripe"))
+		Xunit.Assert.True(System.IO.Directory.Exists(strOrdner + "/\\VALVAVAN\WinStripe"))
+	End Sub
 End Class
