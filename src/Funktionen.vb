@@ -128,14 +128,14 @@ Public Class Funktionen
 				zieldatei = New System.IO.FileStream(Zielverzeichnis + "\" + Dateiinformation.Name, System.IO.FileMode.Create)
 				' Declaring (50) gives 51 elements, but only 50 are used per read.
 				Dim ByteDaten(50) As Byte
-				Dim EndeNichtErreicht As Boolean = False
-				Dim aktuellerByte As Integer
-				While EndeNichtErreicht = False
-					aktuellerByte = Entschlüsselungsstrom.Read(ByteDaten, 0, 50)
-					zieldatei.Write(ByteDaten, 0, aktuellerByte)
+				Dim EndeErreicht As Boolean = False
+				Dim geleseneBytes As Integer
+				While EndeErreicht = False
+					geleseneBytes = Entschlüsselungsstrom.Read(ByteDaten, 0, 50)
+					zieldatei.Write(ByteDaten, 0, geleseneBytes)
 					' The first read that returns fewer than 50 bytes is treated as the end of the
 					' stream.
-					If aktuellerByte <> 50 Then EndeNichtErreicht = True
+					If geleseneBytes <> 50 Then EndeErreicht = True
 				End While
 				Entschlüsselungsstrom.Close()
 				ausgangsDatei.Close()
