@@ -34,18 +34,18 @@ Public Class Funktionen
 				intAktuelleDatei += 1
 				Formular.Invoke(SetzeFortschritt, 0, intAktuelleDatei, Start.Dateien.Count * 2)
 				Dim fsStream As New System.IO.FileStream(Start.Ort + Datei.CodeName, System.IO.FileMode.Open)
-				Dim aby() As Byte
+				Dim abytHash() As Byte
 				Dim sha512 As New System.Security.Cryptography.SHA512Managed
-				aby = sha512.ComputeHash(fsStream)
+				abytHash = sha512.ComputeHash(fsStream)
 				fsStream.Close()
 				' The length check comes first because the byte loop indexes Datei.Hash by the
 				' length of the computed hash.
-				If aby.Length <> Datei.Hash.Length Then
+				If abytHash.Length <> Datei.Hash.Length Then
 					System.Windows.Forms.MessageBox.Show("Das Installationsprogramm ist beschädigt. Versuchen Sie die Installation nach einigen Sekunden Wartezeit noch einmal. Sollte das Problem andauern, so stellen Sie sicher, dass Sie ein unbeschädigtes Installationspaket verwenden und wenden Sie sich gegebenenfalls an das VALVAVAN-Service-Team!", "Installationsprogramm beschädigt!", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1)
 					Return False
 				End If
-				For i As Integer = 0 To aby.Length - 1
-					If aby(i) <> Datei.Hash(i) Then
+				For i As Integer = 0 To abytHash.Length - 1
+					If abytHash(i) <> Datei.Hash(i) Then
 						System.Windows.Forms.MessageBox.Show("Das Installationspaket ist beschädigt. Versuchen Sie die Installation nach einigen Sekunden Wartezeit noch einmal. Sollte das Problem andauern, so stellen Sie sicher, dass Sie ein von VALVAVAN selbst herausgegebenes Installationspaket verwenden, dieses beim Transport/Download o. ä. nicht beschädigt worden ist und wenden Sie sich gegebenenfalls an das VALVAVAN-Service-Team!", "Installationsprogramm beschädigt!", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error, System.Windows.Forms.MessageBoxDefaultButton.Button1)
 						Return False
 					End If
