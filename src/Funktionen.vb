@@ -85,17 +85,17 @@ Public Class Funktionen
 	''' and "B".
 	''' </summary>
 	Public Shared Function ErstelleZielverzeichnis(ByVal Verzeichnis As String) As Boolean
-		Dim zerlageZielverzeichnis() As String = Split(Verzeichnis, "\")
-		Dim strAktuellerPfad As String = zerlageZielverzeichnis(0) + "\"
-		For i As Integer = 1 To zerlageZielverzeichnis.Length - 1
-			If System.IO.Directory.Exists(strAktuellerPfad + "\" + zerlageZielverzeichnis(i)) = False Then
+		Dim zerlegtesZielverzeichnis() As String = Split(Verzeichnis, "\")
+		Dim strAktuellerPfad As String = zerlegtesZielverzeichnis(0) + "\"
+		For i As Integer = 1 To zerlegtesZielverzeichnis.Length - 1
+			If System.IO.Directory.Exists(strAktuellerPfad + "\" + zerlegtesZielverzeichnis(i)) = False Then
 				Try
-					System.IO.Directory.CreateDirectory(strAktuellerPfad + "\" + zerlageZielverzeichnis(i))
+					System.IO.Directory.CreateDirectory(strAktuellerPfad + "\" + zerlegtesZielverzeichnis(i))
 				Catch ex As Exception
 					Return False
 				End Try
 			End If
-			strAktuellerPfad = strAktuellerPfad + "\" + zerlageZielverzeichnis(i)
+			strAktuellerPfad = strAktuellerPfad + "\" + zerlegtesZielverzeichnis(i)
 		Next
 		Return True
 	End Function
@@ -185,5 +185,5 @@ Public Class Funktionen
 	''' Called through Formular.Invoke so the update runs on the form's UI thread. The arguments are
 	''' minimum, current value and maximum.
 	''' </summary>
-	Public Delegate Sub SetzeFortschritt(ByVal Minumum As Integer, ByVal Aktuell As Integer, ByVal Maximum As Integer)
+	Public Delegate Sub SetzeFortschritt(ByVal Minimum As Integer, ByVal Aktuell As Integer, ByVal Maximum As Integer)
 End Class
