@@ -38,7 +38,7 @@ Public Class Start
 		End Get
 	End Property
 
-	Public ReadOnly Property Verknüpfung() As List(Of Verknüpfung)
+	Public ReadOnly Property Verknüpfungen() As List(Of Verknüpfung)
 		Get
 			Return Me.objVerknüpfungen
 		End Get

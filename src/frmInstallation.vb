@@ -72,7 +72,7 @@ Public Class frmInstallation
 	End Sub
 
 	Private Sub ErstelleVerknüpfungen(ByVal Zielverzeichnis As String)
-		For Each objVerknüpfung As Verknüpfung In Me.objStart.Verknüpfung
+		For Each objVerknüpfung As Verknüpfung In Me.objStart.Verknüpfungen
 			Try
 				Dim strOrdner As String
 				Select Case objVerknüpfung.Ort
